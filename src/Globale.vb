@@ -358,7 +358,7 @@ Module Globale
     ''' boolErrorImport.
     ''' </summary>
     Public Sub sUpdatePar(ByVal strParam As String, ByVal strValue As String, ByVal intPosChar As Integer, ByRef intHeaderPos As Integer, ByRef lbListBox As ListBox)
-        Dim intPos As Integer
+        Dim intPos As Integer = -1
         Dim strParValue As String = ""
         Dim strTemp As String
 
