@@ -15,26 +15,29 @@ Public Class FormLanguage
             ' With no resolver, a DTD or external reference in the language file is not fetched.
             textReader.XmlResolver = Nothing
             filereader = textReader
-            While filereader.Read()
-                If filereader.NodeType = XmlNodeType.Element Then
-                    If filereader.GetAttribute("form") = frmMe.Name Then
-                        Dim strCommand As String
-                        strCommand = filereader.GetAttribute("cmd")
-                        Dim strText As String
-                        ' ReadInnerXml moves the reader past the element, so the next Read
-                        ' continues after it.
-                        strText = filereader.ReadInnerXml.ToString
-                        If frmMe.Name = strCommand Then
-                            frmMe.Text = strText
-                        Else
-                            For Each ctrl As Control In frmMe.Controls
-                                sUpdateForm(ctrl, strText, strCommand)
-                            Next
+            Try
+                While filereader.Read()
+                    If filereader.NodeType = XmlNodeType.Element Then
+                        If filereader.GetAttribute("form") = frmMe.Name Then
+                            Dim strCommand As String
+                            strCommand = filereader.GetAttribute("cmd")
+                            Dim strText As String
+                            ' ReadElementContentAsString moves the reader past the element, so the next
+                            ' Read continues after it.
+                            strText = filereader.ReadElementContentAsString.ToString
+                            If frmMe.Name = strCommand Then
+                                frmMe.Text = strText
+                            Else
+                                For Each ctrl As Control In frmMe.Controls
+                                    sUpdateForm(ctrl, strText, strCommand)
+                                Next
+                            End If
                         End If
                     End If
-                End If
-            End While
-            filereader.Close()
+                End While
+            Finally
+                filereader.Close()
+            End Try
         End If
     End Sub
 
@@ -44,7 +47,11 @@ Public Class FormLanguage
     ''' </summary>
     Public Shared Sub sUpdateForm(ByVal ctrlParent As Control, ByVal strValue As String, ByVal strName As String)
         If ctrlParent.Name = strName Then
-            ctrlParent.Text = strValue
+            If ctrlParent.HasChildren Then
+                ctrlParent.Text = strValue
+            Else
+                ctrlParent.Text = If(strValue.Contains("§§"), strValue.Replace("§§", vbCrLf + vbCrLf), strValue.Replace("§", vbCrLf))
+            End If
         Else
             For Each ctrl As Control In ctrlParent.Controls
                 If ctrl.HasChildren Then
@@ -81,17 +88,20 @@ Public Class FormLanguage
             Dim textReader As New XmlTextReader(Application.StartupPath & "\Language_" & strLanguage & ".xml")
             textReader.XmlResolver = Nothing
             filereader = textReader
-            While filereader.Read()
-                If filereader.NodeType = XmlNodeType.Element Then
-                    If filereader.GetAttribute("ID") = strID Then
-                        Dim strText As String
-                        strText = filereader.ReadInnerXml.ToString
-                        fMsg = strText
-                        Exit While
+            Try
+                While filereader.Read()
+                    If filereader.NodeType = XmlNodeType.Element Then
+                        If filereader.GetAttribute("ID") = strID Then
+                            Dim strText As String
+                            strText = filereader.ReadElementContentAsString.ToString
+                            fMsg = strText
+                            Exit While
+                        End If
                     End If
-                End If
-            End While
-            filereader.Close()
+                End While
+            Finally
+                filereader.Close()
+            End Try
         End If
 
         'Sostituisce eventuali 

@@ -108,6 +108,7 @@ Module Globale
                     If Asc(Mid(Value, i, 1)) < 32 Or Asc(Mid(Value, i, 1)) > 127 Then
                         If Not SilentMode Then MessageBox.Show(FormLanguage.fMsg("20045", "Data Error on WIN#1§[Non ASCII chars]", wnumber.ToString("00")), "CapUpgrader", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         ris = -2
+                        Exit For
                     End If
                 Next i
             Else
@@ -186,7 +187,7 @@ Module Globale
                         If ch = 3 Then
                             Stato = 2
                         Else
-                            If ch = Val(Chr(13)) Then
+                            If ch = 13 Then
                                 ris = 1
                             Else
                                 temp = temp & Chr(ch)
@@ -204,7 +205,7 @@ Module Globale
 
                 'Identificazione stato iniziale
                 If ch = 2 Then temp = "" : Stato = 1
-                If ch = Val(Chr(9)) Then temp = "" : Stato = 1
+                If ch = 9 Then temp = "" : Stato = 1
                 'Timeout ricezione finestra
                 If Timeout.ElapsedMilliseconds > 500 Then
                     ris = -1
@@ -339,7 +340,7 @@ Module Globale
 
     ''' <summary>
     ''' Position of the nth case-insensitive occurrence of Str2, searching from Start. For example,
-    ''' InstrN("a,b,c", ",", 2) = 4. If the last search finds nothing, the result is 0.
+    ''' InstrN("a,b,c", ",", 2) = 4. If any search finds nothing, the result is 0.
     ''' </summary>
     Public Function InstrN(ByRef Str1 As String, ByRef Str2 As String, ByRef n As Short, Optional ByRef Start As Object = &H1) As Integer
         Dim i As Integer
@@ -348,6 +349,7 @@ Module Globale
         temp = Start
         For i = 0 To n - 1
             temp = InStr(temp, Str1, Str2, vbTextCompare) + 1
+            If temp = 1 Then Exit For
         Next
         InstrN = temp - 1
     End Function

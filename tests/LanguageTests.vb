@@ -4,11 +4,13 @@ Public Class LanguageTests
         Using lang As New LanguageFile("T",
                 "<T form=""FormMain"" cmd=""FormMain"">Caption</T>",
                 "<T form=""FormMain"" cmd=""btnConnect"">Open</T>",
+                "<T form=""FormMain"" cmd=""lblPort"">Serial§port</T>",
                 "<T form=""FormMain"" cmd=""lblWindow"">One§Two</T>",
                 "<T form=""FormMain"" cmd=""lblValue"">One§§Two§</T>"), frm As New FormMain
             frm.Show()
             Assert.Equal("Caption", frm.Text)
             Assert.Equal("Open", frm.btnConnect.Text)
+            Assert.Equal("Serial" & vbCrLf & "port", frm.lblPort.Text)
             Assert.Equal("One" & vbCrLf & "Two", frm.lblWindow.Text)
             Assert.Equal("One" & vbCrLf & vbCrLf & "Two§", frm.lblValue.Text)
         End Using

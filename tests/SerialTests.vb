@@ -60,6 +60,9 @@ Public Class SerialTests
         Next
         Assert.Equal(ChrW(2), strFrame(0))
         Assert.Equal("0120" & ChrW(3) & intSum.ToString("X2"), strFrame.Substring(2))
+        Answer(vbTab & "?0120 43" & vbCr)
+        Assert.Equal(0, ReadWin(spComPort, 12, strValue, True))
+        Assert.Equal("43", strValue)
     End Sub
 
     <Fact>
