@@ -78,25 +78,25 @@ Module Globale
         ' Stale bytes are dropped so the reply parser does not start on earlier traffic.
         spCom.DiscardInBuffer()
         spCom.WriteTimeout = 2000
-        spCom.Write(MakeReadFRame(wnumber))
+        spCom.Write(MakeReadFrame(wnumber))
 
         ris = fGetResponce(spCom, Value)
 
         If ris = -1 Then
             spCom.DiscardInBuffer()
-            spCom.Write(MakeReadFRame(wnumber))
+            spCom.Write(MakeReadFrame(wnumber))
             ris = fGetResponce(spCom, Value)
         End If
 
         If ris = -1 Then
             spCom.DiscardInBuffer()
-            spCom.Write(MakeReadFRame(wnumber))
+            spCom.Write(MakeReadFrame(wnumber))
             ris = fGetResponce(spCom, Value)
         End If
 
         If ris = -1 Then
             spCom.DiscardInBuffer()
-            spCom.Write(MakeReadFRame(wnumber))
+            spCom.Write(MakeReadFrame(wnumber))
             ris = fGetResponce(spCom, Value)
         End If
 
@@ -123,7 +123,7 @@ Module Globale
     ''' Frame layout is STX, address byte 128+intAddress485, three-digit window number, "0" for
     ''' read, ETX, then a two-digit checksum.
     ''' </summary>
-    Private Function MakeReadFRame(ByRef wnumber As Short) As String
+    Private Function MakeReadFrame(ByRef wnumber As Short) As String
         Dim temp As String
         Dim mes As String
 
@@ -136,7 +136,7 @@ Module Globale
 
         mes = temp & fCks(temp)
 
-        MakeReadFRame = mes
+        MakeReadFrame = mes
     End Function
 
     Private Function MakeWriteFrame(ByRef wnumber As Short, ByRef Value As String) As String
