@@ -24,7 +24,7 @@ Public Class FormLanguage
                             Dim strText As String
                             ' ReadElementContentAsString moves the reader past the element, so the next
                             ' Read continues after it.
-                            strText = filereader.ReadElementContentAsString.ToString
+                            strText = filereader.ReadElementContentAsString
                             If frmMe.Name = strCommand Then
                                 frmMe.Text = strText
                             Else
@@ -93,7 +93,7 @@ Public Class FormLanguage
                     If filereader.NodeType = XmlNodeType.Element Then
                         If filereader.GetAttribute("ID") = strID Then
                             Dim strText As String
-                            strText = filereader.ReadElementContentAsString.ToString
+                            strText = filereader.ReadElementContentAsString
                             fMsg = strText
                             Exit While
                         End If

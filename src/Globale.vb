@@ -129,7 +129,7 @@ Module Globale
 
         temp = ""
         temp = temp & Chr(&H2)
-        temp = temp & ChrW(128 + Val(intAddress485))
+        temp = temp & ChrW(128 + intAddress485)
         temp = temp & wnumber.ToString("000")
         temp = temp & "0"
         temp = temp & Chr(&H3)
@@ -145,7 +145,7 @@ Module Globale
 
         temp = ""
         temp = temp & Chr(&H2)
-        temp = temp & ChrW(128 + Val(intAddress485))
+        temp = temp & ChrW(128 + intAddress485)
         temp = temp & wnumber.ToString("000")
         ' "1" marks a write, and Value follows the window number.
         temp = temp & "1"
@@ -163,7 +163,7 @@ Module Globale
     ''' </summary>
     Public Function fGetResponce(ByRef spCom As SerialPort, ByRef Value As String) As Short
         Dim ris As Integer
-        Dim ch As String
+        Dim ch As Integer
         Dim temp As String
         Dim Timeout As New Stopwatch
         Dim Stato As Integer
@@ -176,7 +176,7 @@ Module Globale
             Timeout.Start()
             Do
                 'Timeout controllo carattere
-                ch = CStr(fGetchar())
+                ch = fGetchar()
                 ' Start on a running Stopwatch does not reset it, so the 500 ms limit covers the
                 ' whole reply, not each character.
                 Timeout.Start()
@@ -218,7 +218,7 @@ Module Globale
             If ris = 1 Then
                 If Len(temp) = 2 Then
                     Value = ""
-                    fGetResponce = CStr(Asc(Mid(temp, 2, 1)))
+                    fGetResponce = Asc(Mid(temp, 2, 1))
                 Else
                     fGetResponce = 0
                     Value = Trim(Mid(temp, 6, Len(temp) - 4))
