@@ -10,11 +10,9 @@ Public Class FormLanguage
     Public Shared Sub sLanguageControl(ByVal frmMe As Form)
         'Legge il file di linguaggio
         If File.Exists(Application.StartupPath & "\Language_" & strLanguage & ".xml") Then
-            Dim filereader As XmlReader
-            Dim textReader As New XmlTextReader(Application.StartupPath & "\Language_" & strLanguage & ".xml")
+            Dim filereader As New XmlTextReader(Application.StartupPath & "\Language_" & strLanguage & ".xml")
             ' With no resolver, a DTD or external reference in the language file is not fetched.
-            textReader.XmlResolver = Nothing
-            filereader = textReader
+            filereader.XmlResolver = Nothing
             Try
                 While filereader.Read()
                     If filereader.NodeType = XmlNodeType.Element Then
@@ -84,17 +82,13 @@ Public Class FormLanguage
 
         'Legge il file di linguaggio
         If File.Exists(Application.StartupPath & "\Language_" & strLanguage & ".xml") Then
-            Dim filereader As XmlReader
-            Dim textReader As New XmlTextReader(Application.StartupPath & "\Language_" & strLanguage & ".xml")
-            textReader.XmlResolver = Nothing
-            filereader = textReader
+            Dim filereader As New XmlTextReader(Application.StartupPath & "\Language_" & strLanguage & ".xml")
+            filereader.XmlResolver = Nothing
             Try
                 While filereader.Read()
                     If filereader.NodeType = XmlNodeType.Element Then
                         If filereader.GetAttribute("ID") = strID Then
-                            Dim strText As String
-                            strText = filereader.ReadElementContentAsString
-                            fMsg = strText
+                            fMsg = filereader.ReadElementContentAsString
                             Exit While
                         End If
                     End If

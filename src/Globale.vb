@@ -125,7 +125,6 @@ Module Globale
     ''' </summary>
     Private Function MakeReadFrame(ByRef wnumber As Short) As String
         Dim temp As String
-        Dim mes As String
 
         temp = ""
         temp = temp & Chr(&H2)
@@ -134,14 +133,11 @@ Module Globale
         temp = temp & "0"
         temp = temp & Chr(&H3)
 
-        mes = temp & fCks(temp)
-
-        MakeReadFrame = mes
+        MakeReadFrame = temp & fCks(temp)
     End Function
 
     Private Function MakeWriteFrame(ByRef wnumber As Short, ByRef Value As String) As String
         Dim temp As String
-        Dim mes As String
 
         temp = ""
         temp = temp & Chr(&H2)
@@ -151,9 +147,7 @@ Module Globale
         temp = temp & "1"
         temp = temp & Value
         temp = temp & Chr(&H3)
-        mes = temp & fCks(temp)
-
-        MakeWriteFrame = mes
+        MakeWriteFrame = temp & fCks(temp)
     End Function
 
     ''' <summary>
